@@ -51,10 +51,10 @@ Public Sub ReadToLoad()
                     Form1.DGV.Item(1, r).Value = Format(CInt(hexstrf) / 100000, "000.00000")
                 Catch
                     Form1.DGV.Item(1, r).Value = ""
+                    ReadData(2 * (r + 1) + 5, 4) = 255
+                    ReadData(2 * (r + 1) + 5, 5) = 255
+                    ReadData(2 * (r + 1) + 5, 6) = 255
                     ReadData(2 * (r + 1) + 5, 7) = 255
-                    ReadData(2 * (r + 1) + 5, 8) = 255
-                    ReadData(2 * (r + 1) + 5, 9) = 255
-                    ReadData(2 * (r + 1) + 5, 10) = 255
                     ' Skips the tone and flag columns for this row.
                     Continue For
                 End Try

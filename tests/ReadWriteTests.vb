@@ -56,7 +56,7 @@ Public Class ReadWriteTests
         ReadToLoad()
         Assert.Equal(New Object() {"144.62500", "Encrypted", "144.62500", "Encrypted"}, Cells(0).Take(4).ToArray())
         Assert.Equal("", F.DGV.Item(1, 1).Value)
-        Assert.Equal(New Byte() {255, 255, 255, 255}, Enumerable.Range(7, 4).Select(Function(c) ReadData(9, c)).ToArray())
+        Assert.Equal(New Byte() {255, 255, 255, 255, 1, 2, 3, 4}, Enumerable.Range(4, 8).Select(Function(c) ReadData(9, c)).ToArray())
         LangFlag = True
         Try
             ReadToLoad()
