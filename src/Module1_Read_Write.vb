@@ -6,7 +6,7 @@ Public Function NUMtoHEX(ByVal num As Integer) As String
     If num < 16 Then NUMtoHEX = Replace("0" + Hex(num), " ", "") Else NUMtoHEX = Replace(Hex(num), " ", "")
 End Function
 Public Sub ReadToLoad()
-    Dim r As Integer, hexstrf As String, hexstrt As String, mode As String, voltstr As String, maxvotl As String
+    Dim r As Integer, hexstrf As String, hexstrt As String, voltstr As String, maxvotl As String
     Form1.ComboBox14.Items.Clear()
     Form1.ComboBox14.Items.Add("OFF")
     ' Stays True only while the grid rows are being filled.
