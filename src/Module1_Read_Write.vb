@@ -6,7 +6,7 @@ Public Function NUMtoHEX(ByVal num As Integer) As String
     If num < 16 Then NUMtoHEX = Replace("0" + Hex(num), " ", "") Else NUMtoHEX = Replace(Hex(num), " ", "")
 End Function
 Public Sub ReadToLoad()
-    Dim r As Integer, hexstrf As String, hexstrt As String, voltstr As String, maxvotl As String
+    Dim r As Integer, hexstrf As String, hexstrt As String, rxtone As String, txtone As String
     Form1.ComboBox14.Items.Clear()
     Form1.ComboBox14.Items.Add("OFF")
     ' Stays True only while the grid rows are being filled.
@@ -65,38 +65,38 @@ Public Sub ReadToLoad()
         ' Rows with an empty receive frequency leave the tone and flag columns as they were.
         If Form1.DGV.Item(1, r).Value <> Nothing Then
             If ((ReadData(2 * (r + 1) + 6, 8) And 2) \ 2) <> 0 Then
-                voltstr = NUMtoHEX(ReadData(2 * (r + 1) + 6, 5)) + NUMtoHEX(ReadData(2 * (r + 1) + 6, 4))
-                maxvotl = NUMtoHEX(ReadData(2 * (r + 1) + 6, 7)) + NUMtoHEX(ReadData(2 * (r + 1) + 6, 6))
-                If voltstr = "FFFF" Then
+                rxtone = NUMtoHEX(ReadData(2 * (r + 1) + 6, 5)) + NUMtoHEX(ReadData(2 * (r + 1) + 6, 4))
+                txtone = NUMtoHEX(ReadData(2 * (r + 1) + 6, 7)) + NUMtoHEX(ReadData(2 * (r + 1) + 6, 6))
+                If rxtone = "FFFF" Then
                     Form1.DGV.Item(2, r).Value = "OFF"
                 Else
                     ' A leading hex digit of 0 means a tone in tenths, so "0885" shows as 88.5. A
                     ' leading 8 gives a digital code with N, so "8023" shows as D023N. A leading C
                     ' gives the same code with I.
-                    If Left(voltstr, 1) = "0" Then
-                        voltstr = Format(Val(voltstr) / 10, "0.0")
-                    ElseIf Left(voltstr, 1) = "8" Then
-                        voltstr = Replace("D" + Mid(voltstr, 2, 3) + "N", " ", "")
-                    ElseIf Left(voltstr, 1) = "C" Then
-                        voltstr = Replace("D" + Mid(voltstr, 2, 3) + "I", " ", "")
+                    If Left(rxtone, 1) = "0" Then
+                        rxtone = Format(Val(rxtone) / 10, "0.0")
+                    ElseIf Left(rxtone, 1) = "8" Then
+                        rxtone = Replace("D" + Mid(rxtone, 2, 3) + "N", " ", "")
+                    ElseIf Left(rxtone, 1) = "C" Then
+                        rxtone = Replace("D" + Mid(rxtone, 2, 3) + "I", " ", "")
                     Else
-                        voltstr = Format(Val(voltstr) / 10, "0.0")
+                        rxtone = Format(Val(rxtone) / 10, "0.0")
                     End If
-                    Form1.DGV.Item(2, r).Value = voltstr
+                    Form1.DGV.Item(2, r).Value = rxtone
                 End If
-                If maxvotl = "FFFF" Then
+                If txtone = "FFFF" Then
                     Form1.DGV.Item(4, r).Value = "OFF"
                 Else
-                    If Left(maxvotl, 1) = "0" Then
-                        maxvotl = Format(Val(maxvotl) / 10, "0.0")
-                    ElseIf Left(maxvotl, 1) = "8" Then
-                        maxvotl = Replace("D" + Mid(maxvotl, 2, 3) + "N", " ", "")
-                    ElseIf Left(maxvotl, 1) = "C" Then
-                        maxvotl = Replace("D" + Mid(maxvotl, 2, 3) + "I", " ", "")
+                    If Left(txtone, 1) = "0" Then
+                        txtone = Format(Val(txtone) / 10, "0.0")
+                    ElseIf Left(txtone, 1) = "8" Then
+                        txtone = Replace("D" + Mid(txtone, 2, 3) + "N", " ", "")
+                    ElseIf Left(txtone, 1) = "C" Then
+                        txtone = Replace("D" + Mid(txtone, 2, 3) + "I", " ", "")
                     Else
-                        maxvotl = Format(Val(maxvotl) / 10, "0.0")
+                        txtone = Format(Val(txtone) / 10, "0.0")
                     End If
-                    Form1.DGV.Item(4, r).Value = maxvotl
+                    Form1.DGV.Item(4, r).Value = txtone
                 End If
             Else
                 If LangFlag Then
