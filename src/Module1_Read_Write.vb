@@ -27,15 +27,15 @@ Public Sub ReadToLoad()
                 ' ComboBox14 lists the 1-based numbers of non-empty channels, after its "OFF"
                 ' entry.
                 Form1.ComboBox14.Items.Add(r + 1)
-                Dim pp As Single = Val(hexstrf) / 100000
+                Dim rxfq As Single = Val(hexstrf) / 100000
                 ' If the frequency is outside RXFQMin..RXFQMax, each ComboBox1 entry is tried in
                 ' turn. If none fits, the last index tried stays selected.
-                If pp >= RXFQMin And pp <= RXFQMax Then
+                If rxfq >= RXFQMin And rxfq <= RXFQMax Then
                 Else
                     For i As Integer = 0 To Com1Max - 1
                         Form1.CB1index = i
                         Form1.ComboBox1.SelectedIndex = i
-                        If pp >= RXFQMin And pp <= RXFQMax Then Exit For
+                        If rxfq >= RXFQMin And rxfq <= RXFQMax Then Exit For
                     Next
                 End If
                 Form1.DGV.Item(1, r).Value = Format(Val(hexstrf) / 100000, "000.00000")
