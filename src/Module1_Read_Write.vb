@@ -210,11 +210,10 @@ Public Sub ReadToLoad()
             .ComboBox17.SelectedIndex = -1
             .ComboBox17.SelectedIndex = 0
         End Try
-        Dim dd As Byte = ReadData(125, 10)
         ' Stored values 0..15 are zero-based channel numbers, matched against the list by value +
         ' 1. If that channel is empty, the selection is left unchanged. Larger values are reset to
         ' 255 and shown as OFF.
-        If dd <= 15 Then
+        If ReadData(125, 10) <= 15 Then
             For i As Integer = 0 To .ComboBox14.Items.Count - 1
                 If Val(.ComboBox14.Items(i)) = ReadData(125, 10) + 1 Then
                     .ComboBox14.SelectedIndex = i
